@@ -60,7 +60,12 @@ Public Class Service1
     End Sub
     Private Sub myTimer_Elapsed(ByVal obj As Object, ByVal e As System.EventArgs)
 
-        myProcess()
+        Try
+            myProcess()
+        Finally
+            RemoveHandler myTimer.Elapsed, AddressOf myTimer_Elapsed
+            AddHandler myTimer.Elapsed, AddressOf myTimer_Elapsed
+        End Try
         loglist.Add("timer ends  " & Now().ToLocalTime.ToString)
         If loglist.Count > 1 Then
             Dim logstr As String = Join(loglist.ToArray, vbNewLine)
@@ -68,6 +73,7 @@ Public Class Service1
 
             System.IO.File.WriteAllText(Logfile, enclogstr)
         End If
+        loglist.Clear()
 
     End Sub
     Private Sub myProcess()
@@ -168,7 +174,7 @@ Public Class Service1
                                 Dim successparam As String = "1"
                                 Dim websessionskey As String = CStr(ubi_cridht("websessions_key"))
                                 Dim reqstr As String = my_Authkey & "|" & userloginkey & "|" & ubicustcode & "|" & companycode & "|" & menttyp & "|" & himselftyp & "|" & successparam & "|" & websessionskey
-                                Dim apiurl1 As String = "http://crm.example/api/app/GetCurrentStatusReqTable?reqstring=" & reqstr
+                                Dim apiurl1 As String = "http://crm.example/api/app/GetCurrentStatusReqTable?reqstring=" & HttpUtility.UrlEncode(reqstr)
                                 loglist.Add(apiurl1)
                                 Dim str1 As String = processGetapi(apiurl1)
                                 If str1.ToLower = "false" Then
@@ -474,7 +480,7 @@ nextline:
             End If
         Else
             If coltype.ToLower = "string" Then
-                strretstr = Chr(34) & colname.Trim & Chr(34) & ":" & Chr(34) & colval & Chr(34)
+                strretstr = Chr(34) & colname.Trim & Chr(34) & ":" & Chr(34) & colval.Replace("\", "\\").Replace(Chr(34), "\" & Chr(34)).Replace(vbCr, "\r").Replace(vbLf, "\n") & Chr(34)
             ElseIf coltype.ToLower = "num" Then
                 strretstr = Chr(34) & colname.Trim & Chr(34) & ":" & colval
             End If

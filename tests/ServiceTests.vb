@@ -138,10 +138,31 @@ Public Class ServiceTests
     End Sub
 
     <Test>
-    Sub TheLogIsEncryptedAndTellsOfTheTick()
-        Started(Line("igb_pty", "Next")).Tick()
+    Sub TheLogIsEncryptedAndTellsOfTheLastTick()
+        Dim service = Started(Line("igb_pty", "Next"))
+        service.Tick()
         Dim log As String = New SimpleEncClass("q").DecryptData(File.ReadAllText("C:/cntr_dir/gb_Logfile.txt"))
         Assert.That(log, Does.StartWith("onstart ").And.Contain("msuccess  True").And.Contain("timer ends"))
+        service.Tick()
+        log = New SimpleEncClass("q").DecryptData(File.ReadAllText("C:/cntr_dir/gb_Logfile.txt"))
+        Assert.That(log, Does.StartWith("myProcess starts  serviceno 2"))
+    End Sub
+
+    <Test>
+    Sub ARunThatFailsLeavesTheTimerToRunTheNext()
+        File.Move("c:/gb_serv/gb_SERV.EXE", "gb_SERV.EXE")
+        Dim service = Started(Line("igb_pty", "Next"))
+        service.Tick()
+        File.Move("gb_SERV.EXE", "c:/gb_serv/gb_SERV.EXE")
+        service.Timer.Interval = 100
+        service.Timer.Start()
+        For tries As Integer = 1 To 100
+            If Schedule()(0) <> Line("igb_pty", "Next") Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        service.Timer.Stop()
+        Threading.Thread.Sleep(500)
+        Assert.That(File.Exists("crm/C001_gb_pty.txt"), [Is].True)
     End Sub
 
     <Test>

@@ -49,7 +49,7 @@ Module Crm
                 Return vm1.EncryptData(Join(customer.Skip(2).Take(9).ToArray, "^^"))
             Case "GetCurrentStatusReqTable"
                 Dim req As String() = query("reqstring").Split("|")
-                Dim customer = SignedIn(req(0).Replace(" ", "+"), req(1))
+                Dim customer = SignedIn(req(0), req(1))
                 Return (customer(0) = req(2) AndAlso customer(6) = req(7) AndAlso Not customer(11).Split(",").Contains(req(4))).ToString.ToLower
             Case "postsaral_masters"
                 Dim json As New Web.Script.Serialization.JavaScriptSerializer
