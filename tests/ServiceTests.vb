@@ -84,6 +84,10 @@ Public Class ServiceTests
         Return File.ReadAllLines("c:/cntr_dir/gb_service.txt")
     End Function
 
+    Private Function Log() As String
+        Return New SimpleEncClass("q").DecryptData(File.ReadAllText("C:/cntr_dir/gb_Logfile.txt"))
+    End Function
+
     Private Function Processed(ByVal kind As String) As Integer
         Return Directory.GetFiles("c:/gainbook/GainBook/Processed", kind & "_*.txt").Count
     End Function
@@ -98,7 +102,7 @@ Public Class ServiceTests
     Sub AWrongPasswordFetchesNoAuthkey()
         Dim lines = {Line("igb_pty", "Next", pwd:="wrong")}
         Started(lines).Tick()
-        Assert.That(New SimpleEncClass("q").DecryptData(File.ReadAllText("C:/cntr_dir/gb_Logfile.txt")), Does.Contain("Authkey not fetched C001"))
+        Assert.That(Log(), Does.Contain("Authkey not fetched C001"))
         Assert.That(Schedule(), [Is].EqualTo(lines))
     End Sub
 
@@ -141,11 +145,9 @@ Public Class ServiceTests
     Sub TheLogIsEncryptedAndTellsOfTheLastTick()
         Dim service = Started(Line("igb_pty", "Next"))
         service.Tick()
-        Dim log As String = New SimpleEncClass("q").DecryptData(File.ReadAllText("C:/cntr_dir/gb_Logfile.txt"))
-        Assert.That(log, Does.StartWith("onstart ").And.Contain("msuccess  True").And.Contain("timer ends"))
+        Assert.That(Log(), Does.StartWith("onstart ").And.Contain("msuccess  True").And.Contain("timer ends"))
         service.Tick()
-        log = New SimpleEncClass("q").DecryptData(File.ReadAllText("C:/cntr_dir/gb_Logfile.txt"))
-        Assert.That(log, Does.StartWith("myProcess starts  serviceno 2"))
+        Assert.That(Log(), Does.StartWith("myProcess starts  serviceno 2"))
     End Sub
 
     <Test>
