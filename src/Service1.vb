@@ -124,7 +124,7 @@ Public Class Service1
                             loglist.Add("case  param " & obj1(n) & " " & Now().ToLocalTime.ToString)
                             Dim mExePath As String = filepath & "\gb_SERV.EXE"
                             Dim mparam As String = obj1(n)
-                            Dim mSuccess48 As Boolean = False
+                            Dim mSuccess As Boolean = False
                             Dim mchangeinFile As Boolean = False
                             Dim procStartInfo As New ProcessStartInfo()
                             procStartInfo.FileName = mExePath
@@ -141,9 +141,9 @@ Public Class Service1
                                 loglist.Add("process gb_serv ends " & Now().ToLocalTime.ToString)
                                 Dim mfiletoUpload As String = gbparampath & "\GainBook\Export\" & Mid(entid, 2, 15).Trim & ".txt"
                                 If IO.File.Exists(mfiletoUpload) Then
-                                    If Split(File.ReadAllText(mfiletoUpload), "!!!").Count > 1 Then mSuccess48 = True
+                                    If Split(File.ReadAllText(mfiletoUpload), "!!!").Count > 1 Then mSuccess = True
                                 End If
-                                loglist.Add("msuccess  " & CStr(mSuccess48) & "  " & obj1(n))
+                                loglist.Add("msuccess  " & CStr(mSuccess) & "  " & obj1(n))
                             Catch ex As Exception
                                 loglist.Add(ex.Message & " error in gb_serv " & entid & " " & Now().ToLocalTime.ToString)
                                 If loglist.Count > 1 Then
@@ -154,7 +154,7 @@ Public Class Service1
                                 End If
                                 Exit Sub
                             End Try
-                            If mSuccess48 Then
+                            If mSuccess Then
                                 Dim mfiletoUpload As String = gbparampath & "\GainBook\Export\" & Mid(entid, 2, 15).Trim & ".txt"
                                 Dim ubi_Timestmp As String = Now.ToString("yyyyMMddhhmmss")
 
@@ -201,8 +201,8 @@ Public Class Service1
 
                                 loglist.Add(" json url " & jsondataStr & " " & Now().ToLocalTime.ToString)
                                 loglist.Add(" urlstring1 " & apiurl1 & " " & Now().ToLocalTime.ToString)
-                                Dim posrtstr As String = processPostapi(jsondataStr, apiurl1)
-                                If posrtstr.ToLower = "true" Then
+                                Dim poststr As String = processPostapi(jsondataStr, apiurl1)
+                                If poststr.ToLower = "true" Then
                                     System.IO.File.WriteAllText("c:\cntr_dir\gb_succ.txt", "True")
                                     mchangeinFile = True
                                 End If
@@ -263,12 +263,12 @@ Public Class Service1
                             Dim mfileord As String = gbparampath & "\GainBook\Import\gb_ord\" & Mid(entid, 2, 15).Trim & ".txt"
                             my_Authkey = HttpUtility.UrlEncode(my_Authkey)
 
-                            Dim posrtstr As String = "http://crm.example/api/app/GetOrderDetailsForSaral?authkey=" & my_Authkey & "&userlogin_keySaralweb=" & ubi_cridht("userlogin_keysaralweb")
+                            Dim apiurl1 As String = "http://crm.example/api/app/GetOrderDetailsForSaral?authkey=" & my_Authkey & "&userlogin_keySaralweb=" & ubi_cridht("userlogin_keysaralweb")
                             Dim str1 As String
                             Try
-                                loglist.Add(posrtstr & vbCrLf)
-                                str1 = processGetapi(posrtstr)
-                                loglist.Add(posrtstr & vbCrLf & " Returnstr=" & str1)
+                                loglist.Add(apiurl1 & vbCrLf)
+                                str1 = processGetapi(apiurl1)
+                                loglist.Add(apiurl1 & vbCrLf & " Returnstr=" & str1)
                                 Dim cptr As Int16 = CType(str1.IndexOf(":"), Int16)
                                 If cptr > 0 Then
                                     Dim mOrdStr As String() = Split(Mid(str1, cptr + 2), "!!!")
@@ -317,8 +317,8 @@ Public Class Service1
                                         If validflag Then
                                             Try
                                                 If lastOrd.ToLower <> "ordno" Then
-                                                    posrtstr = "http://crm.example/api/app/ProcessOrderPharmaSaralSuccess?authkey=" & my_Authkey & "&userlogin_keySaralweb=" & ubi_cridht("userlogin_keysaralweb") & "&billno=" & lastOrd
-                                                    str1 = processGetapi(posrtstr)
+                                                    apiurl1 = "http://crm.example/api/app/ProcessOrderPharmaSaralSuccess?authkey=" & my_Authkey & "&userlogin_keySaralweb=" & ubi_cridht("userlogin_keysaralweb") & "&billno=" & lastOrd
+                                                    str1 = processGetapi(apiurl1)
                                                 End If
                                             Catch ex As Exception
                                                 loglist.Add(ex.Message & vbCrLf & " No response5 from the GAINBOOK portal")
@@ -584,7 +584,7 @@ nextline:
         mreturnstr = useridht("userlogin_key") & "~" & useridht("pwd") & "~" & "~" & "~" & "D" & "~" & useridht("websessions_key") & "~" & DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss") & "~" & useridht("fcmtoken") & "~" & useridht("custcode")
         Dim encmreturnstr = vm1.EncryptData(mreturnstr)
 
-        Return handleAuthForbrckets(encmreturnstr)
+        Return handleAuthForBrackets(encmreturnstr)
 
     End Function
     Public Function getUserloginRowandwebsessionskeyforSaral(ByVal mcustcode As String, ByVal mCustpwd As String) As Hashtable
@@ -651,7 +651,7 @@ nextline:
         response.Close()
         Return tstr
     End Function
-    Public Function handleAuthForbrckets(ByVal AuthStr As String) As String
+    Public Function handleAuthForBrackets(ByVal AuthStr As String) As String
         If AuthStr.Contains("[") Then AuthStr = AuthStr.Replace("[", "%%%%%")
         If AuthStr.Contains("]") Then AuthStr = AuthStr.Replace("]", "^^^^^")
         If AuthStr.Contains("}") Then AuthStr = AuthStr.Replace("}", "$$$$$")
@@ -726,14 +726,14 @@ nextline:
     Private Function GetHCF(ByVal NosList As List(Of Integer)) As Integer
         Dim hcf As Integer = 1
         NosList.Sort()
-        Dim maxNodigit As Integer = NosList(0)
-        For n As Integer = maxNodigit To 1 Step -1
+        Dim minNo As Integer = NosList(0)
+        For n As Integer = minNo To 1 Step -1
             Dim Flag As Boolean = True
             For m As Integer = 0 To NosList.Count - 1
                 Dim mnextNo As Integer = NosList(m)
-                Dim qeutient As Integer = 0
-                Math.DivRem(mnextNo, n, qeutient)
-                If qeutient <> 0 Then
+                Dim remainder As Integer = 0
+                Math.DivRem(mnextNo, n, remainder)
+                If remainder <> 0 Then
                     Flag = False
                     Exit For
                 End If
