@@ -13,7 +13,7 @@ Public Class Service1
     Dim paramfile As String = "c:\cntr_dir\gb_service.txt"
     Dim serviceno As Integer = 0
     Dim loglist As New List(Of String)
-    Dim vm1 As New SimpleEncClass("q")
+    Dim simpleEnc As New SimpleEncClass("q")
     Protected Overrides Sub OnStart(ByVal args() As String)
         Dim mydate As DateTime
         mydate = Now()
@@ -22,15 +22,15 @@ Public Class Service1
         Logfile = "C:\cntr_dir\gb_Logfile.txt"
         loglist.Add("onstart " & Now().ToLocalTime.ToString)
         paramfile = "c:\cntr_dir\gb_service.txt"
-        Dim obj1 As List(Of String) = System.IO.File.ReadAllLines(paramfile).ToList
-        For n As Integer = 0 To obj1.Count - 1
-            Dim mparamline() As String = obj1(n).Split("=")
+        Dim paramlines As List(Of String) = System.IO.File.ReadAllLines(paramfile).ToList
+        For n As Integer = 0 To paramlines.Count - 1
+            Dim mparamline() As String = paramlines(n).Split("=")
             Dim mparams As String() = mparamline(1).Split("|")
             Dim entid = mparamline(0).Trim.ToLower
             Dim mservfreq As Integer = CInt(mparams(8))
             IntervalList.Add(mservfreq)
         Next
-        loglist.Add(obj1(0).ToString & " " & Now().ToLocalTime.ToString)
+        loglist.Add(paramlines(0).ToString & " " & Now().ToLocalTime.ToString)
         SchedulerProcess()
     End Sub
     Sub SchedulerProcess()
@@ -49,7 +49,7 @@ Public Class Service1
             loglist.Add(ex.Message & "  in SchedulerProcess " & Now().ToLocalTime.ToString)
             If loglist.Count > 1 Then
                 Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                Dim enclogstr As String = vm1.EncryptData(logstr)
+                Dim enclogstr As String = simpleEnc.EncryptData(logstr)
                 System.IO.File.WriteAllText(Logfile, enclogstr)
             End If
             Using controller As New System.ServiceProcess.ServiceController("DASerice")
@@ -69,7 +69,7 @@ Public Class Service1
         loglist.Add("timer ends  " & Now().ToLocalTime.ToString)
         If loglist.Count > 1 Then
             Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-            Dim enclogstr As String = vm1.EncryptData(logstr)
+            Dim enclogstr As String = simpleEnc.EncryptData(logstr)
 
             System.IO.File.WriteAllText(Logfile, enclogstr)
         End If
@@ -83,16 +83,16 @@ Public Class Service1
 
         RemoveHandler myTimer.Elapsed, AddressOf myTimer_Elapsed
         Dim changeinfileflag As Boolean = False
-        Dim obj1 As List(Of String) = System.IO.File.ReadAllLines(paramfilepath).ToList
-        For n As Integer = 0 To obj1.Count - 1
-            Dim mparamline() As String = obj1(n).Split("=")
+        Dim paramlines As List(Of String) = System.IO.File.ReadAllLines(paramfilepath).ToList
+        For n As Integer = 0 To paramlines.Count - 1
+            Dim mparamline() As String = paramlines(n).Split("=")
             Dim mparams As String() = mparamline(1).Split("|")
             Dim entid = mparamline(0).Trim.ToLower
             Dim mrepeat As TimeSpan = TimeSpan.FromDays(1)
             Dim currdate As String = Now().ToLocalTime.ToString("yyyyMMddHHmmss")
             Dim runamydate As String = Now().ToLocalTime.ToString("yyyyMMddHHmmss")
             If Not mparams(0).StartsWith("Next") Then runamydate = Left(mparams(0) & "000000", 14)
-            loglist.Add("process second line" & obj1(n) & " " & Now().ToLocalTime.ToString)
+            loglist.Add("process second line" & paramlines(n) & " " & Now().ToLocalTime.ToString)
             Dim filepath As String = mparams(2)
             Dim gbparampath As String = mparams(4)
 
@@ -121,9 +121,9 @@ Public Class Service1
                     loglist.Add("Generated  AuthKey " & my_Authkey)
                     Select Case entid.ToLower
                         Case "igb_pty", "igb_pro"
-                            loglist.Add("case  param " & obj1(n) & " " & Now().ToLocalTime.ToString)
+                            loglist.Add("case  param " & paramlines(n) & " " & Now().ToLocalTime.ToString)
                             Dim mExePath As String = filepath & "\gb_SERV.EXE"
-                            Dim mparam As String = obj1(n)
+                            Dim mparam As String = paramlines(n)
                             Dim mSuccess As Boolean = False
                             Dim mchangeinFile As Boolean = False
                             Dim procStartInfo As New ProcessStartInfo()
@@ -143,12 +143,12 @@ Public Class Service1
                                 If IO.File.Exists(mfiletoUpload) Then
                                     If Split(File.ReadAllText(mfiletoUpload), "!!!").Count > 1 Then mSuccess = True
                                 End If
-                                loglist.Add("msuccess  " & CStr(mSuccess) & "  " & obj1(n))
+                                loglist.Add("msuccess  " & CStr(mSuccess) & "  " & paramlines(n))
                             Catch ex As Exception
                                 loglist.Add(ex.Message & " error in gb_serv " & entid & " " & Now().ToLocalTime.ToString)
                                 If loglist.Count > 1 Then
                                     Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                                    Dim enclogstr As String = vm1.EncryptData(logstr)
+                                    Dim enclogstr As String = simpleEnc.EncryptData(logstr)
 
                                     System.IO.File.WriteAllText(Logfile, enclogstr)
                                 End If
@@ -218,8 +218,8 @@ Public Class Service1
                                         mparams(0) = todate
                                         Dim newline As String = Join(mparams, "|")
                                         mparamline(1) = newline
-                                        obj1(n) = Join(mparamline, "=")
-                                        loglist.Add("new param " & obj1(n).ToString)
+                                        paramlines(n) = Join(mparamline, "=")
+                                        loglist.Add("new param " & paramlines(n).ToString)
                                         loglist.Add("ending next  time " & Now().ToLocalTime.ToString)
                                         changeinfileflag = True
                                         Try
@@ -248,7 +248,7 @@ Public Class Service1
                                         loglist.Add(ex.Message & " error in setting next date " & entid & " " & Now().ToLocalTime.ToString)
                                         If loglist.Count > 1 Then
                                             Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                                            Dim enclogstr As String = vm1.EncryptData(logstr)
+                                            Dim enclogstr As String = simpleEnc.EncryptData(logstr)
                                             System.IO.File.WriteAllText(Logfile, enclogstr)
                                         End If
                                         Exit Sub
@@ -281,10 +281,10 @@ Public Class Service1
                                     System.IO.File.WriteAllLines(mfileord, mOrdStr)
                                     If IO.File.Exists(mfileord) And lencnt > 0 Then
                                         'goto txt import 
-                                        loglist.Add("case  param " & obj1(n) & " " & Now().ToLocalTime.ToString)
+                                        loglist.Add("case  param " & paramlines(n) & " " & Now().ToLocalTime.ToString)
                                         Dim mExePath As String = filepath & "\gb_SERV.EXE"
 
-                                        Dim mparam As String = obj1(n)
+                                        Dim mparam As String = paramlines(n)
 
                                         Dim validflag As Boolean = False
 
@@ -308,7 +308,7 @@ Public Class Service1
                                             loglist.Add(ex.Message & " error in gb_serv " & entid & " " & Now().ToLocalTime.ToString)
                                             If loglist.Count > 1 Then
                                                 Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                                                Dim enclogstr As String = vm1.EncryptData(logstr)
+                                                Dim enclogstr As String = simpleEnc.EncryptData(logstr)
 
                                                 System.IO.File.WriteAllText(Logfile, enclogstr)
                                             End If
@@ -324,7 +324,7 @@ Public Class Service1
                                                 loglist.Add(ex.Message & vbCrLf & " No response5 from the GAINBOOK portal")
                                                 If loglist.Count > 1 Then
                                                     Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                                                    Dim enclogstr As String = vm1.EncryptData(logstr)
+                                                    Dim enclogstr As String = simpleEnc.EncryptData(logstr)
                                                     System.IO.File.WriteAllText(Logfile, enclogstr)
                                                 End If
                                                 Exit Sub
@@ -340,14 +340,14 @@ Public Class Service1
                                                 mparams(0) = todate
                                                 Dim newline As String = Join(mparams, "|")
                                                 mparamline(1) = newline
-                                                obj1(n) = Join(mparamline, "=")
+                                                paramlines(n) = Join(mparamline, "=")
 
                                                 changeinfileflag = True
                                             Catch ex As Exception
                                                 loglist.Add(ex.Message & " error in setting next date " & entid & " " & Now().ToLocalTime.ToString)
                                                 If loglist.Count > 1 Then
                                                     Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                                                    Dim enclogstr As String = vm1.EncryptData(logstr)
+                                                    Dim enclogstr As String = simpleEnc.EncryptData(logstr)
                                                     System.IO.File.WriteAllText(Logfile, enclogstr)
                                                 End If
                                                 Exit Sub
@@ -360,7 +360,7 @@ Public Class Service1
                                 loglist.Add(ex.Message & vbCrLf & " No response1 from the GAINBOOK portal")
                                 If loglist.Count > 1 Then
                                     Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                                    Dim enclogstr As String = vm1.EncryptData(logstr)
+                                    Dim enclogstr As String = simpleEnc.EncryptData(logstr)
                                     System.IO.File.WriteAllText(Logfile, enclogstr)
                                 End If
                                 Exit Sub
@@ -373,7 +373,7 @@ Public Class Service1
                     loglist.Add(ex.Message & " error in uploading saral " & entid & " " & Now().ToLocalTime.ToString)
                     If loglist.Count > 1 Then
                         Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                        Dim enclogstr As String = vm1.EncryptData(logstr)
+                        Dim enclogstr As String = simpleEnc.EncryptData(logstr)
                         System.IO.File.WriteAllText(Logfile, enclogstr)
                     End If
                     Exit Sub
@@ -383,14 +383,14 @@ nextline:
         Next
         Try
             If changeinfileflag Then
-                System.IO.File.WriteAllLines(paramfilepath, obj1.ToArray)
+                System.IO.File.WriteAllLines(paramfilepath, paramlines.ToArray)
                 loglist.Add(" writing new lines to gb_service " & Now().ToLocalTime.ToString)
             End If
         Catch ex As Exception
             loglist.Add(ex.Message & " error in writing next txt file " & ServiceType & " " & Now().ToLocalTime.ToString)
             If loglist.Count > 1 Then
                 Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                Dim enclogstr As String = vm1.EncryptData(logstr)
+                Dim enclogstr As String = simpleEnc.EncryptData(logstr)
                 System.IO.File.WriteAllText(Logfile, enclogstr)
             End If
             Exit Sub
@@ -527,7 +527,7 @@ nextline:
             loglist.Add(ex.Message & " error in writing next txt file " & ServiceType & " " & Now().ToLocalTime.ToString)
             If loglist.Count > 1 Then
                 Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                Dim enclogstr As String = vm1.EncryptData(logstr)
+                Dim enclogstr As String = simpleEnc.EncryptData(logstr)
                 System.IO.File.WriteAllText(Logfile, enclogstr)
             End If
             Exit Function
@@ -572,7 +572,7 @@ nextline:
             loglist.Add(ex.Message & " error in writing next txt file " & ServiceType & " " & Now().ToLocalTime.ToString)
             If loglist.Count > 1 Then
                 Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                Dim enclogstr As String = vm1.EncryptData(logstr)
+                Dim enclogstr As String = simpleEnc.EncryptData(logstr)
                 System.IO.File.WriteAllText(Logfile, enclogstr)
             End If
             Exit Function
@@ -582,7 +582,7 @@ nextline:
     Public Function GenerateAuthKey(ByVal useridht As Hashtable) As String
         Dim mreturnstr As String
         mreturnstr = useridht("userlogin_key") & "~" & useridht("pwd") & "~" & "~" & "~" & "D" & "~" & useridht("websessions_key") & "~" & DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss") & "~" & useridht("fcmtoken") & "~" & useridht("custcode")
-        Dim encmreturnstr = vm1.EncryptData(mreturnstr)
+        Dim encmreturnstr = simpleEnc.EncryptData(mreturnstr)
 
         Return handleAuthForBrackets(encmreturnstr)
 
@@ -593,7 +593,7 @@ nextline:
         Dim userloginhashtable As New Hashtable
         If notoken Then
             loglist.Add("line:553a " & mcustcode & "  " & "****")
-            Dim ubi_mcustcode As String = vm1.EncryptData(mcustcode & "^^" & mCustpwd)
+            Dim ubi_mcustcode As String = simpleEnc.EncryptData(mcustcode & "^^" & mCustpwd)
             loglist.Add("line:553 " & ubi_mcustcode)
             ubi_mcustcode = HttpUtility.UrlEncode(ubi_mcustcode)
             Dim apiurl1 As String = "http://crm.example/api/app/getuserloginandwebsessionskey?custcode=" & ubi_mcustcode
@@ -605,7 +605,7 @@ nextline:
                 loglist.Add(mcustcode & "^^" & "****" & vbCrLf & ex.Message & vbCrLf & "No Token  from the GainBook portal")
                 If loglist.Count > 1 Then
                     Dim logstr As String = Join(loglist.ToArray, vbNewLine)
-                    Dim enclogstr As String = vm1.EncryptData(logstr)
+                    Dim enclogstr As String = simpleEnc.EncryptData(logstr)
                     System.IO.File.WriteAllText(Logfile, enclogstr)
                 End If
                 Return userloginhashtable
@@ -616,7 +616,7 @@ nextline:
         End If
 
         If mreturnstr <> "false" And mreturnstr.Length > 0 Then
-            Dim unencrstr = vm1.DecryptData(mreturnstr)
+            Dim unencrstr = simpleEnc.DecryptData(mreturnstr)
             loglist.Add(" retstr received   " & Now().ToLocalTime.ToString)
             Dim ptr() As String = Split(unencrstr, "^^")
             If ptr.Count = 9 Then

@@ -4,7 +4,7 @@
 ' (customer, then the record it serves). It keeps the masters it receives and the bill numbers
 ' confirmed as files in its working folder.
 Module Crm
-    Dim vm1 As New SimpleEncClass("q")
+    Dim simpleEnc As New SimpleEncClass("q")
     Dim customers As New List(Of String())
     Dim orders As New List(Of String())
 
@@ -32,7 +32,7 @@ Module Crm
 
     ' The customer whose sign-in keys the auth key and userlogin_keysaralweb carry; none throws.
     Function SignedIn(ByVal authkey As String, ByVal userloginkey As String) As String()
-        Dim auth As String() = vm1.DecryptData(authkey).Split("~")
+        Dim auth As String() = simpleEnc.DecryptData(authkey).Split("~")
         Return customers.Single(Function(c) c(2) = auth(0) AndAlso c(6) = auth(5) AndAlso c(7) = userloginkey)
     End Function
 
@@ -44,9 +44,9 @@ Module Crm
         Dim query = request.QueryString
         Select Case request.Url.Segments.Last
             Case "getuserloginandwebsessionskey"
-                Dim login As String() = Split(vm1.DecryptData(query("custcode")), "^^")
+                Dim login As String() = Split(simpleEnc.DecryptData(query("custcode")), "^^")
                 Dim customer = customers.Single(Function(c) c(0) = login(0) AndAlso c(1) = login(1))
-                Return vm1.EncryptData(Join(customer.Skip(2).Take(9).ToArray, "^^"))
+                Return simpleEnc.EncryptData(Join(customer.Skip(2).Take(9).ToArray, "^^"))
             Case "GetCurrentStatusReqTable"
                 Dim req As String() = query("reqstring").Split("|")
                 Dim customer = SignedIn(req(0), req(1))
