@@ -15,9 +15,6 @@ Public Class Service1
     Dim loglist As New List(Of String)
     Dim simpleEnc As New SimpleEncClass("q")
     Protected Overrides Sub OnStart(ByVal args() As String)
-        Dim mydate As DateTime
-        mydate = Now()
-        mydate.ToString("yyyyMMddhhmmss")
         loglist.Clear()
         Logfile = "C:\cntr_dir\gb_Logfile.txt"
         loglist.Add("onstart " & Now().ToLocalTime.ToString)
@@ -26,7 +23,6 @@ Public Class Service1
         For n As Integer = 0 To paramlines.Count - 1
             Dim mparamline() As String = paramlines(n).Split("=")
             Dim mparams As String() = mparamline(1).Split("|")
-            Dim entid = mparamline(0).Trim.ToLower
             Dim mservfreq As Integer = CInt(mparams(8))
             IntervalList.Add(mservfreq)
         Next
@@ -88,7 +84,6 @@ Public Class Service1
             Dim mparamline() As String = paramlines(n).Split("=")
             Dim mparams As String() = mparamline(1).Split("|")
             Dim entid = mparamline(0).Trim.ToLower
-            Dim mrepeat As TimeSpan = TimeSpan.FromDays(1)
             Dim currdate As String = Now().ToLocalTime.ToString("yyyyMMddHHmmss")
             Dim runamydate As String = Now().ToLocalTime.ToString("yyyyMMddHHmmss")
             If Not mparams(0).StartsWith("Next") Then runamydate = Left(mparams(0) & "000000", 14)
@@ -210,7 +205,6 @@ Public Class Service1
                                     Try
                                         Dim freqinmin As Integer = CInt(mparams(8))
                                         loglist.Add("start setting next  time " & Now().ToLocalTime.ToString)
-                                        Dim ubifromdate As String = Left(mparams(1) & "00000000", 14)
 
                                         Dim fromdate As String = Left(mparams(0) & "000000", 14)
                                         Dim todate As String = NextDateByPeriod(uploadperiod, fromdate, freqinmin)
@@ -331,7 +325,6 @@ Public Class Service1
                                             End Try
                                             Try
                                                 Dim freqinmin As Integer = CInt(mparams(8))
-                                                Dim ubifromdate As String = Left(mparams(1) & "00000000", 14)
 
 
                                                 Dim fromdate As String = Left(mparams(0) & "000000", 14)
@@ -499,7 +492,6 @@ nextline:
         loglist.Add("Localfilefullname " & Localfilefullname)
         loglist.Add("ftpurl " & ftpserverpath)
         Try
-            Dim fileName = IO.Path.GetFileName(LFilePath)
             Dim request As FtpWebRequest = FtpWebRequest.Create(ftpserverpath)
             request.Credentials = New NetworkCredential(ftpuser.Normalize, ftppwd.Normalize)
 
@@ -544,7 +536,6 @@ nextline:
         loglist.Add("Localfilefullname " & Localfilefullname)
         loglist.Add("ftpurl " & ftpserverpath)
         Try
-            Dim fileName = IO.Path.GetFileName(LFilePath)
             Dim request As FtpWebRequest = FtpWebRequest.Create(ftpserverpath)
             request.Credentials = New NetworkCredential(ftpuser.Normalize, ftppwd.Normalize)
 
@@ -752,12 +743,10 @@ nextline:
             Case "1" ' MINUTEs
 
                 Dim d = Now().ToLocalTime + TimeSpan.FromMinutes(mRepeat)
-                actionDate = d.ToString("yyyyMMddHHmmss")
                 actionDate = Left(d.ToString("yyyyMMddHHmmss"), 12) & "00"
 
             Case "0" 'days
                 Dim d = Now().ToLocalTime + TimeSpan.FromDays(mRepeat) 'uses immutable pattern. (ie doesn't modify d)
-                d.ToShortDateString()
                 actionDate = Left(d.ToString("yyyyMMddHHmmss"), 8) & "000000"
             Case Else
 
